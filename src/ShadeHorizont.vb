@@ -313,7 +313,7 @@ Public Class ShadeHorizont
             GetSolarFactors = 40
             Exit Function
         End If
-        If True = (Index3 > 4) Then
+        If True = (Index3 > 2) Then
             GetSolarFactors = 50
             Exit Function
         End If

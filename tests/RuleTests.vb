@@ -20,6 +20,8 @@ Public Class RuleTests
         Assert.Equal(20.0, Shade.GetSolarFactors(-1, 0, 0))
         Assert.Equal(30.0, Shade.GetSolarFactors(1, 5, 0))
         Assert.Equal(40.0, Shade.GetSolarFactors(1, -1, 0))
+        Assert.Equal(50.0, Shade.GetSolarFactors(1, 0, 3))
+        Assert.Equal(50.0, Shade.GetSolarFactors(1, 0, 4))
         Assert.Equal(60.0, Shade.GetSolarFactors(1, 0, -1))
     End Sub
 
