@@ -440,6 +440,10 @@ Public Class ShadeHorizont
             Next
         Next
         JulianDay = 1   'Dagens nummer
+        ' The season windows centre on the days of highest (MaxV) and lowest (MinV) noon sun
+        ' that PrepairSolarCurves found.
+        JulianDay2 = MaxV
+        JulianDay3 = MinV
 
         For Index1 = 1 To 365 Step JulianDay 'Daglængten varierer fra 4 til 20 Timer
             LowTop = Index1 <= JulianDay3 + 18
@@ -1379,6 +1383,7 @@ Public Class ShadeHorizont
             ' start day.
             Decl1 = Func_Declination(MDeclination)
             Decl2 = Func_Declination(MinV)
+            MaxV = MDeclination
             MDeclination = 182.5
             ' Eight steps of 22.8125 days cover half a year: 182.5 + 8*22.8125 = 365. So Decla(1)
             ' is day 205.3125 and Decla(8) is day 365 before being overwritten.

@@ -47,6 +47,17 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub SeasonFactors_ComeFromTheWeeksOfHighestAndLowestSun()
+        Dim Shade As ShadeHorizont = JobTests.PreparedSite()
+        JobTests.BlockBelow(Shade, 20)
+        Shade.Calculate(12)
+        ' At 56 degrees the summer noon sun clears 20 degrees more often than the year's; the
+        ' winter noon sun (about 10.5 degrees) never does.
+        Assert.True(Shade.GetSolarFactors(1, 0, 1) > Shade.GetSolarFactors(1, 0, 0) + 0.05)
+        Assert.Equal(0.0, Shade.GetSolarFactors(1, 0, 2))
+    End Sub
+
+    <Fact>
     Public Sub DirectFacadeFactors_FollowTheSunsSideOfNoon()
         Dim Shade As ShadeHorizont = JobTests.PreparedSite()
         ' Block the afternoon half of the sky: columns past noon (180).
