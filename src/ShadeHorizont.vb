@@ -108,7 +108,7 @@ Public Class ShadeHorizont
             ViewText = "Nr=" & Mp.nr & " Season = " & Mp.Season & " Name = " & Mp.Name & vbCrLf
             ViewText = ViewText & "AngleLow=" & Format(Mp.AngleLow, "0.00") & " AngleHigh=" & Format(Mp.AngleHigh, "0.00") & vbCrLf
             ViewText = ViewText & "TopAngleLow=" & Format(Mp.TopAngleLow, "0.00") & " BottomAngleLow=" & Format(Mp.BottomAngleLow, "0.00") & vbCrLf
-            ViewText = ViewText & "TopAngleHigh=" & Format(Mp.TopAngleHigh, "0.00") & " TopAngleHigh=" & Format(Mp.TopAngleHigh, "0.00") & vbCrLf
+            ViewText = ViewText & "TopAngleHigh=" & Format(Mp.TopAngleHigh, "0.00") & " BottomAngleHigh=" & Format(Mp.BottomAngleHigh, "0.00") & vbCrLf
             ViewText = ViewText & "OpacTopAngleHigh 0=" & Format(Mp.OpacTopAngleHigh(0), "0.00") & " 1=" & Format(Mp.OpacTopAngleHigh(1), "0.00") & " 2=" & Format(Mp.OpacTopAngleHigh(2), "0.00") & vbCrLf
             ViewText = ViewText & "OpacTopAngleLow 0=" & Format(Mp.OpacTopAngleLow(0), "0.00") & " 1=" & Format(Mp.OpacTopAngleLow(1), "0.00") & " 2=" & Format(Mp.OpacTopAngleLow(2), "0.00") & vbCrLf
             ViewText = ViewText & "OpacBottomAngleHigh 0=" & Format(Mp.OpacBottomAngleHigh(0), "0.00") & " 1=" & Format(Mp.OpacBottomAngleHigh(1), "0.00") & " 2=" & Format(Mp.OpacBottomAngleHigh(2), "0.00") & vbCrLf
@@ -131,9 +131,7 @@ Public Class ShadeHorizont
             MsgBox(S)
         End If
         Console.WriteLine("PrepairSolarCurves")
-        ' Indexing the returned text with (0) takes its first character, so IsNumeric tests only
-        ' that character.
-        S = PrePaireSky()(0)
+        S = PrePaireSky()
         If IsNumeric(S) = False Then
             MsgBox(S)
         End If
@@ -522,8 +520,8 @@ Public Class ShadeHorizont
                             ShadeCounter(2, 2, SeasonNr) = ShadeCounter(2, 2, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
                         Next Index4
                     Next Index3
-                    ' Slot 3 samples columns 180..360 here and 0..180 again below, so column 180
-                    ' is counted twice.
+                    ' Slot 3 samples columns 180..360, here and again below; the repeat leaves its
+                    ' ratio as it is.
                     For Index3 = 0 To 180 Step SkyViewStep
                         For Index4 = 0 To 90 Step SkyViewStep
                             HalfGroundAngle = 1 + Index4 / 90
@@ -531,16 +529,15 @@ Public Class ShadeHorizont
                             ShadeCounter(2, 3, SeasonNr) = ShadeCounter(2, 3, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
                         Next Index4
                     Next Index3
-                    ' Slot 4 samples columns 0..270 here and 270..360 below, so column 270 is
-                    ' counted twice.
-                    For Index3 = -180 To 90 Step SkyViewStep
+                    ' Slot 4 samples columns 0..90 here and 270..360 below.
+                    For Index3 = -180 To -90 Step SkyViewStep
                         For Index4 = 0 To 90 Step SkyViewStep
                             HalfGroundAngle = 1 + Index4 / 90
                             TotalCounter(2, 4, SeasonNr) = TotalCounter(2, 4, SeasonNr) + NextGroundAngle3 * HalfGroundAngle
                             ShadeCounter(2, 4, SeasonNr) = ShadeCounter(2, 4, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
                         Next Index4
                     Next Index3
-                    For Index3 = -180 To 0 Step SkyViewStep
+                    For Index3 = 0 To 180 Step SkyViewStep
                         For Index4 = 0 To 90 Step SkyViewStep
                             HalfGroundAngle = 1 + Index4 / 90
                             TotalCounter(2, 3, SeasonNr) = TotalCounter(2, 3, SeasonNr) + NextGroundAngle3 * HalfGroundAngle
@@ -769,14 +766,14 @@ Public Class ShadeHorizont
                                 ShadeCounter(2, 3, SeasonNr) = ShadeCounter(2, 3, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
                             Next Index4
                         Next Index3
-                        For Index3 = -180 To 90 Step SkyViewStep
+                        For Index3 = -180 To -90 Step SkyViewStep
                             For Index4 = 0 To 90 Step SkyViewStep
                                 HalfGroundAngle = 1 + Index4 / 90
                                 TotalCounter(2, 4, SeasonNr) = TotalCounter(2, 4, SeasonNr) + NextGroundAngle3 * HalfGroundAngle
                                 ShadeCounter(2, 4, SeasonNr) = ShadeCounter(2, 4, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
                             Next Index4
                         Next Index3
-                        For Index3 = -180 To 0 Step SkyViewStep
+                        For Index3 = 0 To 180 Step SkyViewStep
                             For Index4 = 0 To 90 Step SkyViewStep
                                 HalfGroundAngle = 1 + Index4 / 90
                                 TotalCounter(2, 3, SeasonNr) = TotalCounter(2, 3, SeasonNr) + NextGroundAngle3 * HalfGroundAngle
@@ -876,8 +873,8 @@ Public Class ShadeHorizont
     End Function
 
     Private Function IntLow(ByVal variable As Double) As Integer
-        ' Rounds up as -Int(-x): 2.3 gives 3, -2.3 gives -2, and whole numbers are unchanged.
-        IntLow = -fix(-variable)
+        ' Rounds down as Int(x): 2.3 gives 2, -2.3 gives -3, and whole numbers are unchanged.
+        IntLow = fix(variable)
         Return IntLow
     End Function
     Private Function Altitude(ByVal Declinatio As Double, ByVal HourAngl As Double) As Double
@@ -1263,14 +1260,14 @@ Public Class ShadeHorizont
         ' at the cell centre. Cells are clamped to 0..1, so overlapping parts add up until a cell
         ' reaches 0.
         tTopLineHigh = WitdhIn(90, 0, LineRegression(Point, mAngleLowNz(Index), mAngleHighNZ(Index), mTopAngleLow(Index), mTopAngleHigh(Index)))
-        ' IntLow rounds up, so the cell range starts at the whole degree at or above each line.
+        ' IntLow rounds down, so each line's cell is the whole degree at or below it.
         tTopLineIntHigh = IntLow(tTopLineHigh)
         tBottomLineHigh = WitdhIn(90, 0, LineRegression(Point, mAngleLowNz(Index), mAngleHighNZ(Index), mBottomAngleLow(Index), mBottomAngleHigh(Index)))
         tBottomLineIntHigh = IntLow(tBottomLineHigh) 'Set rest of reel second at the point
         tOpacTopAngleHigh = LineRegression(Point, mAngleLowNz(Index), mAngleHighNZ(Index), mOpacTopAngleLow(Index), mOpacTopAngleHigh(Index))
         tOpacBottomAngleHigh = LineRegression(Point, mAngleLowNz(Index), mAngleHighNZ(Index), mOpacBottomAngleLow(Index), mOpacBottomAngleHigh(Index))
         Select Case True
-            ' When bottom and top round up to the same whole degree, nothing is changed and 0 is
+            ' When bottom and top round down to the same whole degree, nothing is changed and 0 is
             ' returned.
             Case tBottomLineIntHigh = tTopLineIntHigh
                 Return 0

@@ -11,6 +11,7 @@ Public Class SolarHorizontPoint
     Public TopAngleLow As Double
     Public BottomAngleLow As Double
     Public TopAngleHigh As Double
+    Public BottomAngleHigh As Double
     Public ReflexStart As Double
     Public ReflexStop As Double
     Public OpacTopAngleHigh(2) As Double

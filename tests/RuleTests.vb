@@ -58,7 +58,7 @@ Public Class RuleTests
     End Sub
 
     <Fact>
-    Public Sub DirectFacadeFactors_FollowTheSunsSideOfNoon()
+    Public Sub FacadeFactors_FollowTheSunsSideOfNoonAndTheirHalfOfTheSky()
         Dim Shade As ShadeHorizont = JobTests.PreparedSite()
         ' Block the afternoon half of the sky: columns past noon (180).
         For Column = 181 To 360
@@ -70,5 +70,16 @@ Public Class RuleTests
         Assert.Equal(1.0, Shade.GetSolarFactors(1, 2, 0), 9)
         Assert.Equal(0.0, Shade.GetSolarFactors(1, 3, 0), 9)
         Assert.InRange(Shade.GetSolarFactors(1, 1, 0), 0.3, 0.7)
+        ' The sky factor of each facade samples its own half of the sky: west (3) sees only
+        ' blocked sky but column 180, and north (4) sees only open sky once the south is blocked.
+        Assert.InRange(Shade.GetSolarFactors(2, 3, 0), 0.0, 0.05)
+        Shade.PrePaireSky()
+        For Column = 91 To 269
+            For Row = 0 To 90
+                Shade.SetSkyView(Column, Row, 0)
+            Next
+        Next
+        Shade.Calculate(12)
+        Assert.Equal(1.0, Shade.GetSolarFactors(2, 4, 0), 9)
     End Sub
 End Class
