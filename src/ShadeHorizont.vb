@@ -104,7 +104,6 @@ Public Class ShadeHorizont
         If Mp Is Nothing Then
             ViewText = "This point are not set!"
         Else
-            Mp = MPoint(PointNr)
             ViewText = "Nr=" & Mp.nr & " Season = " & Mp.Season & " Name = " & Mp.Name & vbCrLf
             ViewText = ViewText & "AngleLow=" & Format(Mp.AngleLow, "0.00") & " AngleHigh=" & Format(Mp.AngleHigh, "0.00") & vbCrLf
             ViewText = ViewText & "TopAngleLow=" & Format(Mp.TopAngleLow, "0.00") & " BottomAngleLow=" & Format(Mp.BottomAngleLow, "0.00") & vbCrLf
@@ -295,27 +294,27 @@ Public Class ShadeHorizont
         ' An invalid index returns a separate code per failed test (10, 20, 30, 40, 50, 60)
         ' instead of raising, so callers must check indices themselves. The initial 70 is always
         ' overwritten.
-        If True = (Index1 > 2) Then
+        If Index1 > 2 Then
             GetSolarFactors = 10
             Exit Function
         End If
-        If True = (Index1 < 0) Then
+        If Index1 < 0 Then
             GetSolarFactors = 20
             Exit Function
         End If
-        If True = (Index2 > 4) Then
+        If Index2 > 4 Then
             GetSolarFactors = 30
             Exit Function
         End If
-        If True = (Index2 < 0) Then
+        If Index2 < 0 Then
             GetSolarFactors = 40
             Exit Function
         End If
-        If True = (Index3 > 2) Then
+        If Index3 > 2 Then
             GetSolarFactors = 50
             Exit Function
         End If
-        If True = (Index3 < 0) Then
+        If Index3 < 0 Then
             GetSolarFactors = 60
             Exit Function
         End If
@@ -325,10 +324,10 @@ Public Class ShadeHorizont
     Public Function GetSolarCurves(Index1 As Int32, Index2 As Int32) As Double Implements IShadeHorizont.GetSolarCurves
         ' Index1 picks a declination row (0..8 accepted) and Index2 a 0.1-hour time step (0..240).
         ' Out-of-range indices return codes 10 to 40.
-        If True = (Index1 > 8) Then Return 10
-        If True = (Index1 < 0) Then Return 20
-        If True = (Index2 > 240) Then Return 30
-        If True = (Index2 < 0) Then Return 40
+        If Index1 > 8 Then Return 10
+        If Index1 < 0 Then Return 20
+        If Index2 > 240 Then Return 30
+        If Index2 < 0 Then Return 40
         GetSolarCurves = SkyHight(Index1, Index2)
         Return GetSolarCurves
     End Function
@@ -628,7 +627,6 @@ Public Class ShadeHorizont
             Dim HalfGroundAngle As Double   'halvdelen til kanterne af hvert grad i SkyView
             Dim Index0x, Index1, Index2, Index3, Index4 As Integer
             Dim CosSide, SineSide As Integer
-            Dim FlPihalf, FlSeason As Boolean
             Dim NextGroundAngle3 As Double 'Den vinkel solen har skygget et punkt i et skyview
             Dim GroundTemp, RadiTemp, AzimuthHor As Integer
             Dim SeasonNr As Integer
@@ -707,10 +705,9 @@ Public Class ShadeHorizont
                 Check3 = Index1 <= MaxTop
                 Check4 = Index1 >= MaxBottom
                 SummerDay = Check3 And Check4
-                FlSeason = True
-                If FlSeason = WinterDay Then
+                If WinterDay Then
                     SeasonNr = 2                           'This is the dorminant day that mirrored
-                ElseIf FlSeason = SummerDay Then
+                ElseIf SummerDay Then
                     SeasonNr = 1
                 Else
                     SeasonNr = 0
@@ -788,23 +785,22 @@ Public Class ShadeHorizont
                             Next Index4
                         Next Index3
 
-                        FlPihalf = True
-                        If FlPihalf = (HourAngle >= -180 And HourAngle < -90) Then
+                        If HourAngle >= -180 And HourAngle < -90 Then
                             CosSide = 2
                             CosToGroundAngle8 = Math.Abs(Math.Cos((BestHourDeg + 90) / 180 * Pi))
                             SineSide = 4
                             SineToGroundAngle8 = Math.Abs(Math.Cos((BestHourDeg - 180) / 180 * Pi))
-                        ElseIf FlPihalf = (HourAngle >= -90 And HourAngle < 0) Then
+                        ElseIf HourAngle >= -90 And HourAngle < 0 Then
                             CosSide = 2
                             CosToGroundAngle8 = Math.Abs(Math.Cos((BestHourDeg + 90) / 180 * Pi))
                             SineSide = 1
                             SineToGroundAngle8 = Math.Abs(Math.Cos((BestHourDeg) / 180 * Pi))
-                        ElseIf FlPihalf = (HourAngle >= 0 And HourAngle < 90) Then
+                        ElseIf HourAngle >= 0 And HourAngle < 90 Then
                             CosSide = 3
                             CosToGroundAngle8 = Math.Abs(Math.Cos((BestHourDeg + 90) / 180 * Pi))
                             SineSide = 1
                             SineToGroundAngle8 = Math.Abs(Math.Cos((BestHourDeg) / 180 * Pi))
-                        ElseIf FlPihalf = (HourAngle >= 90 And HourAngle <= 180) Then
+                        ElseIf HourAngle >= 90 And HourAngle <= 180 Then
                             CosSide = 3
                             CosToGroundAngle8 = Math.Abs(Math.Cos((BestHourDeg + 90) / 180 * Pi))
                             SineSide = 4
