@@ -145,16 +145,12 @@ Public Class ShadeHorizont
 #End Region
 #Region "AboutSetup Part"
     Public Function get_NrOfDetails(pVal As Integer) As Integer
-        Dim myVersion As Integer
         ' pVal is not read; the count comes from NrOfPoint.
-        myVersion = NrOfPoint
-        Return myVersion
+        Return NrOfPoint
     End Function
     Public Function set_NrOfDetails(NewAntal As Integer) As Integer
-        Dim myVersion As Integer
-        myVersion = NewAntal
         SetPartNr(NewAntal)
-        Return myVersion
+        Return NewAntal
     End Function
     'Sets the number Of parts in a day  =NrOfDetails
     Public Function SetPartNr(Index As Integer) As Integer
@@ -886,9 +882,7 @@ Public Class ShadeHorizont
         timeAngle = Math.Abs(Time - 12) * 15 ' 180 = winkle til måling af woinkle given i 24 timer fra 0-24
         danglx2 = timeAngle * Pi / 180
         danglx1 = Altitude(Decl, danglx2) / Pi * 180  'Winkle Der er afstand til horizont
-        Dim temp As Double
-        temp = WitdhIn(90, 0, danglx1)
-        Return temp
+        Return WitdhIn(90, 0, danglx1)
     End Function
 
 
@@ -1294,7 +1288,6 @@ Public Class ShadeHorizont
         Return 1
     End Function
     Private Function TestA(ByVal TV As Double) As Double
-        Dim Temp As Int32 = TV
         TestA = SkyHight(TV, 120)
     End Function
 #End Region
@@ -1347,7 +1340,6 @@ Public Class ShadeHorizont
             ' 1.100 give 2200 ms.
             Dim T1 As Integer = DateTimeOffset.UtcNow.Millisecond
             Dim T2 As Integer = DateTimeOffset.UtcNow.Second
-            Dim P1 As Date = Now
 
             Dim RunIndex As Integer = 0 'jorunnen til Loopende
             Dim JulianDay As Double = 0
@@ -1394,7 +1386,6 @@ Public Class ShadeHorizont
                 SkyHight(RunIndex, 0) = DegreeOf(Altitude(Decla(RunIndex), DayAngle))
             Next RunIndex
             Dim Index1 As Integer = 0
-            Index1 = 1
             For Index1 = 1 To 240
                 ' Hour angle from the column is |i/10 - 12| * 15 degrees: column 60 (6:00) gives
                 ' 90 and column 120 gives 0. Values are clamped to 0..90.
@@ -1413,9 +1404,7 @@ Public Class ShadeHorizont
                 FirstTime = T2 * 1000 + T1
                 LastTime = T4 * 1000 + T3
             End If
-            Dim Temp4 As Long = LastTime - FirstTime
-            Dim NewText As String = Temp4
-            Return NewText
+            Return CLng(LastTime - FirstTime)
         Catch ex As Exception
             Return "Error in SolarHorizont.PrepairSolarCurves " & ex.ToString
         End Try
