@@ -348,7 +348,7 @@ Public Class ShadeHorizont
 #Region "Calculate Part"
     Function Calc1(key As Int64) As Double
         'Key = 1287
-        Dim AltitudeRad, AltitudeDeg, MAltitude, Diff As Double
+        Dim AltitudeRad, AltitudeDeg, MAltitude, DiffPart As Double
         ' Walks every day 1..365 and every whole hour 0..23. It sums sun-weighted totals and the
         ' share SkyView leaves open, then SetShadingFactors turns them into factors. SkyView (from
         ' PrePaireSky) and the cached latitude must be set first. Returns 1, or 12 only when the
@@ -363,16 +363,16 @@ Public Class ShadeHorizont
         Dim JulianDay3 As Double
         Dim JDRunner2 As Double
         Dim SkyViewStep As Integer 'Degrees omkring huset den stepgameisk brugt 2,3,4 til at løbe hurtigere igenmen Det fucked up resultatet
-        Dim Deklination(10, 10) '8 vindues kurver
+        Dim WindowShare(10, 10) '8 vindues kurver
         Dim TimeDeg, GroundAngle, CosToGroundAngle, SineToGroundAngle As Double
         Dim W_Decline As Single
         Dim BestHourDeg As Integer
         Dim BestHourAngle, CosToGroundAngle8, SineToGroundAngle8, AngleHoriOver As Double
-        Dim CumCosToGroundAngle, LocalSine As Double
-        Dim HalfGroundAngle As Single   'halvdelen til kanterne af hvert grad i SkyView
+        Dim CumCosToGroundAngle, CosAltitude As Double
+        Dim ElevationWeight As Single   'halvdelen til kanterne af hvert grad i SkyView
         Dim Index0x, Index1x, Index1, Index2, Index3, Index4 As Integer
         Dim CosSide, SineSide As Integer
-        Dim NextGroundAngle3 As Double 'Den vinkel solen har skygget et punkt i et skyview
+        Dim SineAltitude As Double 'Den vinkel solen har skygget et punkt i et skyview
         Dim GroundTemp, RadiTemp, AzimuthHor As Integer
         Dim SeasonNr As Integer
         Dim LowTop, LowBottom, WrapLow, HighTop, HighBottom, DayPositive As Boolean
@@ -380,7 +380,7 @@ Public Class ShadeHorizont
         Index1x = 1
         For Index0x = 0 To 2
             For Index2 = 0 To 4
-                Deklination(Index2, Index0x) = 0
+                WindowShare(Index2, Index0x) = 0
             Next
             PointValue = 0
             ' Splits columns 1..3600 into 8 blocks of 450 (3600/450 = 8, loop 0..7). Each block
@@ -409,15 +409,15 @@ Public Class ShadeHorizont
                 End Select
                 For Index1 = RadiTemp To PointValue
                     ' Each column adds its high-minus-low span as a fraction of 90.
-                    Diff = (mHighAngle(Index1, Index0x) - mLowAngle(Index1, Index0x)) / 90
-                    Deklination(0, Index0x) = Deklination(0, Index0x) + Diff 'Afstanden mellem to sidevinduer
-                    Deklination(GroundTemp, Index0x) = Deklination(GroundTemp, Index0x) + Diff
-                    Deklination(AzimuthHor, Index0x) = Deklination(AzimuthHor, Index0x) + Diff
+                    DiffPart = (mHighAngle(Index1, Index0x) - mLowAngle(Index1, Index0x)) / 90
+                    WindowShare(0, Index0x) = WindowShare(0, Index0x) + DiffPart 'Afstanden mellem to sidevinduer
+                    WindowShare(GroundTemp, Index0x) = WindowShare(GroundTemp, Index0x) + DiffPart
+                    WindowShare(AzimuthHor, Index0x) = WindowShare(AzimuthHor, Index0x) + DiffPart
                 Next Index1
             Next
             ' Slots 1..4 become 1 minus their sum over 3600. Slot 0 keeps the raw total.
             For Index2 = 1 To 4               'Decend
-                Deklination(Index2, Index0x) = 1 - (Deklination(Index2, Index0x) / 3600)
+                WindowShare(Index2, Index0x) = 1 - (WindowShare(Index2, Index0x) / 3600)
             Next
         Next
 
@@ -472,20 +472,19 @@ Public Class ShadeHorizont
                 AltitudeRad = Altitude(W_Decline, BestHourAngle) 'Solens Altitude som winkel i Radianer
                 AltitudeDeg = AltitudeRad / Pi * 180
                 MAltitude = Math.Max(0, AltitudeDeg)
-                LocalSine = Math.Cos(AltitudeRad)
+                CosAltitude = Math.Cos(AltitudeRad)
                 ' Equals sin(altitude), the weight of direct sun on a horizontal surface.
-                ' LocalSine is cos(altitude).
-                NextGroundAngle3 = Math.Cos(Pi / 2 - AltitudeRad)
+                SineAltitude = Math.Cos(Pi / 2 - AltitudeRad)
                 SkyViewStep = 3
                 ' Hours with the sun at or below the horizon add nothing to any total.
                 If AltitudeRad > 0 Then
                     '' Ene stråling med vinget af SkyView der er 0 grader fra syd=Horizontal
 
-                    TotalCounter(1, 0, SeasonNr) = TotalCounter(1, 0, SeasonNr) + NextGroundAngle3
+                    TotalCounter(1, 0, SeasonNr) = TotalCounter(1, 0, SeasonNr) + SineAltitude
                     ' Row is the altitude floored to whole degrees and never below 0.
                     ' ShadeCounter/TotalCounter is then the sun-weighted open share at the sun's
                     ' cell.
-                    ShadeCounter(1, 0, SeasonNr) = ShadeCounter(1, 0, SeasonNr) + SkyView(BestHourDeg, Int(MAltitude)) * NextGroundAngle3
+                    ShadeCounter(1, 0, SeasonNr) = ShadeCounter(1, 0, SeasonNr) + SkyView(BestHourDeg, Int(MAltitude)) * SineAltitude
                     ''Vinkel til falde flade
                     For Index3 = -180 To 180 Step SkyViewStep ' GradientAngle hvert gradent for sig
                         For Index4 = 0 To 90 Step SkyViewStep
@@ -493,57 +492,57 @@ Public Class ShadeHorizont
                             ' horizon to 2 at the zenith, and scaled by this hour's sin(altitude).
                             ' A full circle is 121 azimuths by 31 elevations, with a weight sum of
                             ' 121*46.5 = 5626.5 per unit of sin(altitude).
-                            HalfGroundAngle = 1 + Index4 / 90
+                            ElevationWeight = 1 + Index4 / 90
                             '0 og 180 grader viser sydsiden
-                            TotalCounter(2, 0, SeasonNr) = TotalCounter(2, 0, SeasonNr) + NextGroundAngle3 * HalfGroundAngle
-                            ShadeCounter(2, 0, SeasonNr) = ShadeCounter(2, 0, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
+                            TotalCounter(2, 0, SeasonNr) = TotalCounter(2, 0, SeasonNr) + SineAltitude * ElevationWeight
+                            ShadeCounter(2, 0, SeasonNr) = ShadeCounter(2, 0, SeasonNr) + SkyView(Index3 + 180, Index4) * ElevationWeight * SineAltitude
                         Next Index4
                     Next Index3
                     ' Slot 1 samples columns 90..270.
                     For Index3 = -90 To 90 Step SkyViewStep
                         For Index4 = 0 To 90 Step SkyViewStep
-                            HalfGroundAngle = 1 + Index4 / 90
-                            TotalCounter(2, 1, SeasonNr) = TotalCounter(2, 1, SeasonNr) + NextGroundAngle3 * HalfGroundAngle
-                            ShadeCounter(2, 1, SeasonNr) = ShadeCounter(2, 1, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
+                            ElevationWeight = 1 + Index4 / 90
+                            TotalCounter(2, 1, SeasonNr) = TotalCounter(2, 1, SeasonNr) + SineAltitude * ElevationWeight
+                            ShadeCounter(2, 1, SeasonNr) = ShadeCounter(2, 1, SeasonNr) + SkyView(Index3 + 180, Index4) * ElevationWeight * SineAltitude
                         Next Index4
                     Next Index3
                     ' Slot 2 samples columns 0..180.
                     For Index3 = -180 To 0 Step SkyViewStep
                         For Index4 = 0 To 90 Step SkyViewStep
-                            HalfGroundAngle = 1 + Index4 / 90
-                            TotalCounter(2, 2, SeasonNr) = TotalCounter(2, 2, SeasonNr) + NextGroundAngle3 * HalfGroundAngle
-                            ShadeCounter(2, 2, SeasonNr) = ShadeCounter(2, 2, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
+                            ElevationWeight = 1 + Index4 / 90
+                            TotalCounter(2, 2, SeasonNr) = TotalCounter(2, 2, SeasonNr) + SineAltitude * ElevationWeight
+                            ShadeCounter(2, 2, SeasonNr) = ShadeCounter(2, 2, SeasonNr) + SkyView(Index3 + 180, Index4) * ElevationWeight * SineAltitude
                         Next Index4
                     Next Index3
                     ' Slot 3 samples columns 180..360, here and again below; the repeat leaves its
                     ' ratio as it is.
                     For Index3 = 0 To 180 Step SkyViewStep
                         For Index4 = 0 To 90 Step SkyViewStep
-                            HalfGroundAngle = 1 + Index4 / 90
-                            TotalCounter(2, 3, SeasonNr) = TotalCounter(2, 3, SeasonNr) + NextGroundAngle3 * HalfGroundAngle
-                            ShadeCounter(2, 3, SeasonNr) = ShadeCounter(2, 3, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
+                            ElevationWeight = 1 + Index4 / 90
+                            TotalCounter(2, 3, SeasonNr) = TotalCounter(2, 3, SeasonNr) + SineAltitude * ElevationWeight
+                            ShadeCounter(2, 3, SeasonNr) = ShadeCounter(2, 3, SeasonNr) + SkyView(Index3 + 180, Index4) * ElevationWeight * SineAltitude
                         Next Index4
                     Next Index3
                     ' Slot 4 samples columns 0..90 here and 270..360 below.
                     For Index3 = -180 To -90 Step SkyViewStep
                         For Index4 = 0 To 90 Step SkyViewStep
-                            HalfGroundAngle = 1 + Index4 / 90
-                            TotalCounter(2, 4, SeasonNr) = TotalCounter(2, 4, SeasonNr) + NextGroundAngle3 * HalfGroundAngle
-                            ShadeCounter(2, 4, SeasonNr) = ShadeCounter(2, 4, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
+                            ElevationWeight = 1 + Index4 / 90
+                            TotalCounter(2, 4, SeasonNr) = TotalCounter(2, 4, SeasonNr) + SineAltitude * ElevationWeight
+                            ShadeCounter(2, 4, SeasonNr) = ShadeCounter(2, 4, SeasonNr) + SkyView(Index3 + 180, Index4) * ElevationWeight * SineAltitude
                         Next Index4
                     Next Index3
                     For Index3 = 0 To 180 Step SkyViewStep
                         For Index4 = 0 To 90 Step SkyViewStep
-                            HalfGroundAngle = 1 + Index4 / 90
-                            TotalCounter(2, 3, SeasonNr) = TotalCounter(2, 3, SeasonNr) + NextGroundAngle3 * HalfGroundAngle
-                            ShadeCounter(2, 3, SeasonNr) = ShadeCounter(2, 3, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
+                            ElevationWeight = 1 + Index4 / 90
+                            TotalCounter(2, 3, SeasonNr) = TotalCounter(2, 3, SeasonNr) + SineAltitude * ElevationWeight
+                            ShadeCounter(2, 3, SeasonNr) = ShadeCounter(2, 3, SeasonNr) + SkyView(Index3 + 180, Index4) * ElevationWeight * SineAltitude
                         Next Index4
                     Next Index3
                     For Index3 = 90 To 180 Step SkyViewStep
                         For Index4 = 0 To 90 Step SkyViewStep
-                            HalfGroundAngle = 1 + Index4 / 90
-                            TotalCounter(2, 4, SeasonNr) = TotalCounter(2, 4, SeasonNr) + NextGroundAngle3 * HalfGroundAngle
-                            ShadeCounter(2, 4, SeasonNr) = ShadeCounter(2, 4, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
+                            ElevationWeight = 1 + Index4 / 90
+                            TotalCounter(2, 4, SeasonNr) = TotalCounter(2, 4, SeasonNr) + SineAltitude * ElevationWeight
+                            ShadeCounter(2, 4, SeasonNr) = ShadeCounter(2, 4, SeasonNr) + SkyView(Index3 + 180, Index4) * ElevationWeight * SineAltitude
                         Next Index4
                     Next Index3
 
@@ -576,8 +575,8 @@ Public Class ShadeHorizont
                         CosSide = 3
                         SineSide = 4
                     End If
-                    AngleHoriOver = LocalSine * CosToGroundAngle8
-                    CumCosToGroundAngle = LocalSine * SineToGroundAngle8
+                    AngleHoriOver = CosAltitude * CosToGroundAngle8
+                    CumCosToGroundAngle = CosAltitude * SineToGroundAngle8
                     If AltitudeRad > 0 Then
                         ''For lodret vægge
                         If CosSide > 0 Then
@@ -618,12 +617,12 @@ Public Class ShadeHorizont
             Dim TimeDeg, GroundAngle, CosToGroundAngle, SineToGroundAngle As Double
             Dim BestHourDeg As Integer
             Dim BestHourAngle, CosToGroundAngle8, SineToGroundAngle8, AngleHoriOver As Double
-            Dim CumCosToGroundAngle, LocalSine As Double
+            Dim CumCosToGroundAngle, CosAltitude As Double
             Dim SumTime As Double
-            Dim HalfGroundAngle As Double   'halvdelen til kanterne af hvert grad i SkyView
+            Dim ElevationWeight As Double   'halvdelen til kanterne af hvert grad i SkyView
             Dim Index0x, Index1, Index2, Index3, Index4 As Integer
             Dim CosSide, SineSide As Integer
-            Dim NextGroundAngle3 As Double 'Den vinkel solen har skygget et punkt i et skyview
+            Dim SineAltitude As Double 'Den vinkel solen har skygget et punkt i et skyview
             Dim GroundTemp, RadiTemp, AzimuthHor As Integer
             Dim SeasonNr As Integer
             Dim MinTop, MinBottom, MaxTop, MaxBottom As Double
@@ -721,63 +720,63 @@ Public Class ShadeHorizont
                     AltitudeRad = Altitude(Decl1, BestHourAngle) 'Solens Altitude som winkel i Radianer
                     AltitudeDeg = AltitudeRad / Pi * 180
                     MAltitude = Math.Max(0, AltitudeDeg)
-                    LocalSine = Math.Cos(AltitudeRad)
-                    NextGroundAngle3 = Math.Cos(Pi / 2 - AltitudeRad)
+                    CosAltitude = Math.Cos(AltitudeRad)
+                    SineAltitude = Math.Cos(Pi / 2 - AltitudeRad)
                     SkyViewStep = 3
                     If AltitudeRad > 0 Then
                         '' Ene stråling med vinget af SkyView der er 0 grader fra syd=Horizontal
 
-                        TotalCounter(1, 0, SeasonNr) = TotalCounter(1, 0, SeasonNr) + NextGroundAngle3
-                        ShadeCounter(1, 0, SeasonNr) = ShadeCounter(1, 0, SeasonNr) + SkyView(BestHourDeg, CInt(MAltitude)) * NextGroundAngle3
+                        TotalCounter(1, 0, SeasonNr) = TotalCounter(1, 0, SeasonNr) + SineAltitude
+                        ShadeCounter(1, 0, SeasonNr) = ShadeCounter(1, 0, SeasonNr) + SkyView(BestHourDeg, CInt(MAltitude)) * SineAltitude
                         ''Vinkel til falde flade
                         For Index3 = -180 To 180 Step SkyViewStep ' GradientAngle hvert gradent for sig
                             For Index4 = 0 To 90 Step SkyViewStep
-                                HalfGroundAngle = 1 + Index4 / 90
+                                ElevationWeight = 1 + Index4 / 90
                                 '0 og 180 grader viser sydsiden
-                                TotalCounter(2, 0, SeasonNr) = TotalCounter(2, 0, SeasonNr) + NextGroundAngle3 * HalfGroundAngle
-                                ShadeCounter(2, 0, SeasonNr) = ShadeCounter(2, 0, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
+                                TotalCounter(2, 0, SeasonNr) = TotalCounter(2, 0, SeasonNr) + SineAltitude * ElevationWeight
+                                ShadeCounter(2, 0, SeasonNr) = ShadeCounter(2, 0, SeasonNr) + SkyView(Index3 + 180, Index4) * ElevationWeight * SineAltitude
                             Next Index4
                         Next Index3
                         For Index3 = -90 To 90 Step SkyViewStep
                             For Index4 = 0 To 90 Step SkyViewStep
-                                HalfGroundAngle = 1 + Index4 / 90
-                                TotalCounter(2, 1, SeasonNr) = TotalCounter(2, 1, SeasonNr) + NextGroundAngle3 * HalfGroundAngle
-                                ShadeCounter(2, 1, SeasonNr) = ShadeCounter(2, 1, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
+                                ElevationWeight = 1 + Index4 / 90
+                                TotalCounter(2, 1, SeasonNr) = TotalCounter(2, 1, SeasonNr) + SineAltitude * ElevationWeight
+                                ShadeCounter(2, 1, SeasonNr) = ShadeCounter(2, 1, SeasonNr) + SkyView(Index3 + 180, Index4) * ElevationWeight * SineAltitude
                             Next Index4
                         Next Index3
                         For Index3 = -180 To 0 Step SkyViewStep
                             For Index4 = 0 To 90 Step SkyViewStep
-                                HalfGroundAngle = 1 + Index4 / 90
-                                TotalCounter(2, 2, SeasonNr) = TotalCounter(2, 2, SeasonNr) + NextGroundAngle3 * HalfGroundAngle
-                                ShadeCounter(2, 2, SeasonNr) = ShadeCounter(2, 2, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
+                                ElevationWeight = 1 + Index4 / 90
+                                TotalCounter(2, 2, SeasonNr) = TotalCounter(2, 2, SeasonNr) + SineAltitude * ElevationWeight
+                                ShadeCounter(2, 2, SeasonNr) = ShadeCounter(2, 2, SeasonNr) + SkyView(Index3 + 180, Index4) * ElevationWeight * SineAltitude
                             Next Index4
                         Next Index3
                         For Index3 = 0 To 180 Step SkyViewStep
                             For Index4 = 0 To 90 Step SkyViewStep
-                                HalfGroundAngle = 1 + Index4 / 90
-                                TotalCounter(2, 3, SeasonNr) = TotalCounter(2, 3, SeasonNr) + NextGroundAngle3 * HalfGroundAngle
-                                ShadeCounter(2, 3, SeasonNr) = ShadeCounter(2, 3, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
+                                ElevationWeight = 1 + Index4 / 90
+                                TotalCounter(2, 3, SeasonNr) = TotalCounter(2, 3, SeasonNr) + SineAltitude * ElevationWeight
+                                ShadeCounter(2, 3, SeasonNr) = ShadeCounter(2, 3, SeasonNr) + SkyView(Index3 + 180, Index4) * ElevationWeight * SineAltitude
                             Next Index4
                         Next Index3
                         For Index3 = -180 To -90 Step SkyViewStep
                             For Index4 = 0 To 90 Step SkyViewStep
-                                HalfGroundAngle = 1 + Index4 / 90
-                                TotalCounter(2, 4, SeasonNr) = TotalCounter(2, 4, SeasonNr) + NextGroundAngle3 * HalfGroundAngle
-                                ShadeCounter(2, 4, SeasonNr) = ShadeCounter(2, 4, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
+                                ElevationWeight = 1 + Index4 / 90
+                                TotalCounter(2, 4, SeasonNr) = TotalCounter(2, 4, SeasonNr) + SineAltitude * ElevationWeight
+                                ShadeCounter(2, 4, SeasonNr) = ShadeCounter(2, 4, SeasonNr) + SkyView(Index3 + 180, Index4) * ElevationWeight * SineAltitude
                             Next Index4
                         Next Index3
                         For Index3 = 0 To 180 Step SkyViewStep
                             For Index4 = 0 To 90 Step SkyViewStep
-                                HalfGroundAngle = 1 + Index4 / 90
-                                TotalCounter(2, 3, SeasonNr) = TotalCounter(2, 3, SeasonNr) + NextGroundAngle3 * HalfGroundAngle
-                                ShadeCounter(2, 3, SeasonNr) = ShadeCounter(2, 3, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
+                                ElevationWeight = 1 + Index4 / 90
+                                TotalCounter(2, 3, SeasonNr) = TotalCounter(2, 3, SeasonNr) + SineAltitude * ElevationWeight
+                                ShadeCounter(2, 3, SeasonNr) = ShadeCounter(2, 3, SeasonNr) + SkyView(Index3 + 180, Index4) * ElevationWeight * SineAltitude
                             Next Index4
                         Next Index3
                         For Index3 = 90 To 180 Step SkyViewStep
                             For Index4 = 0 To 90 Step SkyViewStep
-                                HalfGroundAngle = 1 + Index4 / 90
-                                TotalCounter(2, 4, SeasonNr) = TotalCounter(2, 4, SeasonNr) + NextGroundAngle3 * HalfGroundAngle
-                                ShadeCounter(2, 4, SeasonNr) = ShadeCounter(2, 4, SeasonNr) + SkyView(Index3 + 180, Index4) * HalfGroundAngle * NextGroundAngle3
+                                ElevationWeight = 1 + Index4 / 90
+                                TotalCounter(2, 4, SeasonNr) = TotalCounter(2, 4, SeasonNr) + SineAltitude * ElevationWeight
+                                ShadeCounter(2, 4, SeasonNr) = ShadeCounter(2, 4, SeasonNr) + SkyView(Index3 + 180, Index4) * ElevationWeight * SineAltitude
                             Next Index4
                         Next Index3
 
@@ -806,8 +805,8 @@ Public Class ShadeHorizont
                             SineSide = 4
                         End If
 
-                        AngleHoriOver = LocalSine * CosToGroundAngle8
-                        CumCosToGroundAngle = LocalSine * SineToGroundAngle8
+                        AngleHoriOver = CosAltitude * CosToGroundAngle8
+                        CumCosToGroundAngle = CosAltitude * SineToGroundAngle8
 
                         If CosSide > 0 Then
                             TotalCounter(1, CosSide, SeasonNr) = TotalCounter(1, CosSide, SeasonNr) + CosToGroundAngle8
