@@ -80,7 +80,7 @@ Public Class ShadeHorizont
 
     Dim MinV, MaxV As Double
 
-    Dim Pi As Double = 3.1415926535897931
+    Dim Pi As Double = Math.PI
     Dim Season As Boolean = True
     Dim Season_Index As Integer = 0
 #Region "Init Class Part"
@@ -839,13 +839,13 @@ Public Class ShadeHorizont
 
 
     Private Function Func_Declination(JulianDay As Double) As Double
-        Dim MVariable As Double
-        Dim aa As Double
+        Dim DeclinationDeg As Double
+        Dim DayAngle As Double
         ' Declination is 23.45 * sin(360*(284+n)/365) degrees, returned in radians. Day 172 gives
         ' about +23.45 and day 355 about -23.45.
-        aa = RadiansOf(360 * (284 + JulianDay) / 365)
-        MVariable = 23.45 * Math.Sin(aa)
-        Func_Declination = RadiansOf(MVariable)
+        DayAngle = RadiansOf(360 * (284 + JulianDay) / 365)
+        DeclinationDeg = 23.45 * Math.Sin(DayAngle)
+        Func_Declination = RadiansOf(DeclinationDeg)
     End Function
     ''' <summary>
     ''' Returns the sine of solar altitude (cosine of zenith) for a declination and hour angle in
@@ -859,14 +859,13 @@ Public Class ShadeHorizont
         ' cos of solar Altitude  
         CosZenith = Cos_Latittude * Cos_Declination * Cos_HourAngle + Sin_Declination * Sin_Latittude
     End Function
-    Private Function fix(ByVal variable) As Integer
+    Private Function RoundDown(ByVal variable) As Integer
         Return Int(variable)
     End Function
 
     Private Function IntLow(ByVal variable As Double) As Integer
         ' Rounds down as Int(x): 2.3 gives 2, -2.3 gives -3, and whole numbers are unchanged.
-        IntLow = fix(variable)
-        Return IntLow
+        Return RoundDown(variable)
     End Function
     Private Function Altitude(ByVal Declinatio As Double, ByVal HourAngl As Double) As Double
         ' Result is in radians and negative when the sun is below the horizon.
@@ -981,7 +980,7 @@ Public Class ShadeHorizont
     End Function
     Private Sub SetShadingFactors()
         Dim TempTotalv, TempShadev As Double
-        Dim tTempTotalv As Double
+        Dim SkyWeight As Double
 
         ' Kind 1 is the direct factor: all-year in slot 0 and per season in slots 1 and 2. A
         ' season without sun samples takes the all-year value, and no samples at all gives 1.
@@ -995,12 +994,12 @@ Public Class ShadeHorizont
             ' Kind 2 blends 0.8 of the sky ratio with 0.2 of the same season's direct factor; sky
             ' 0.5 and direct 0.9 give 0.58. Kind 1 must be written first in each pass because kind
             ' 2 reads it.
-            tTempTotalv = 0.8
+            SkyWeight = 0.8
             TempTotalv = TotalCounter(2, Index2, 0) + TotalCounter(2, Index2, 1) + TotalCounter(2, Index2, 2)
             TempShadev = ShadeCounter(2, Index2, 0) + ShadeCounter(2, Index2, 1) + ShadeCounter(2, Index2, 2)
-            If TempTotalv > 0 Then MShadingFactors(2, Index2, 0) = (TempShadev / TempTotalv * tTempTotalv) + MShadingFactors(1, Index2, 0) * (1 - tTempTotalv) Else MShadingFactors(2, Index2, 0) = 1
-            If TotalCounter(2, Index2, 1) > 0 Then MShadingFactors(2, Index2, 1) = (ShadeCounter(2, Index2, 1) / TotalCounter(2, Index2, 1) * tTempTotalv) + MShadingFactors(1, Index2, 1) * (1 - tTempTotalv) Else MShadingFactors(2, Index2, 1) = MShadingFactors(2, Index2, 0)
-            If TotalCounter(2, Index2, 2) > 0 Then MShadingFactors(2, Index2, 2) = (ShadeCounter(2, Index2, 2) / TotalCounter(2, Index2, 2) * tTempTotalv) + MShadingFactors(1, Index2, 2) * (1 - tTempTotalv) Else MShadingFactors(2, Index2, 2) = MShadingFactors(2, Index2, 0)
+            If TempTotalv > 0 Then MShadingFactors(2, Index2, 0) = (TempShadev / TempTotalv * SkyWeight) + MShadingFactors(1, Index2, 0) * (1 - SkyWeight) Else MShadingFactors(2, Index2, 0) = 1
+            If TotalCounter(2, Index2, 1) > 0 Then MShadingFactors(2, Index2, 1) = (ShadeCounter(2, Index2, 1) / TotalCounter(2, Index2, 1) * SkyWeight) + MShadingFactors(1, Index2, 1) * (1 - SkyWeight) Else MShadingFactors(2, Index2, 1) = MShadingFactors(2, Index2, 0)
+            If TotalCounter(2, Index2, 2) > 0 Then MShadingFactors(2, Index2, 2) = (ShadeCounter(2, Index2, 2) / TotalCounter(2, Index2, 2) * SkyWeight) + MShadingFactors(1, Index2, 2) * (1 - SkyWeight) Else MShadingFactors(2, Index2, 2) = MShadingFactors(2, Index2, 0)
         Next
     End Sub
 
